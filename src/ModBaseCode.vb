@@ -39,6 +39,7 @@ Module ModBaseCode
 
     Sub InitProg()
         If Mid(AppPath, 1, 6) = "file:\" Then AppPath = Mid(AppPath, 7)
+        If Mid(AppPath, 1, 5) = "file:" Then AppPath = Mid(AppPath, 6)
         If Mid(PathConfig, 1, 6) = "file:\" Then PathConfig = Mid(PathConfig, 7)
 
         ChargesToutesVariables()

@@ -31,9 +31,9 @@ Module ModCalculGPS
         lat2Rad = lat2 * DEG2RAD
 
         difflong = Math.Abs(lon1 - lon2) * DEG2RAD
-        ' For identical points rounding can leave this a hair above 1, and Math.Acos then returns
-        ' NaN.
-        difflat = (Math.Sin(lat1Rad) * Math.Sin(lat2Rad) + (Math.Cos(lat1Rad) * Math.Cos(lat2Rad) * Math.Cos(difflong)))
+        ' For identical points rounding can leave this a hair above 1, so it is kept at 1 at most
+        ' for Math.Acos, which would return NaN.
+        difflat = Math.Min(1, (Math.Sin(lat1Rad) * Math.Sin(lat2Rad) + (Math.Cos(lat1Rad) * Math.Cos(lat2Rad) * Math.Cos(difflong))))
 
         difflat = Math.Acos(difflat) * RAD2DEG
         ' One degree of arc with the km radius gives about 111.19 km.

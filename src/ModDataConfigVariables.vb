@@ -104,6 +104,10 @@ Module ModDataConfigVariables
     Public LastUpdate As Date = Now
     Public TimeOutWeb As Integer = 5000
     Public ProxyUse As Boolean = True
+    ''' <summary>
+    ''' Site of the updates: version.txt and the download page
+    ''' </summary>
+    Public UrlUpdate As String = "http://www.flightlogs.example/MKGPXExport/"
 
     ''' <summary>
     ''' As Doubles, both start at 0 until a stored value is loaded.
@@ -159,6 +163,7 @@ Module ModDataConfigVariables
         LoadConfig(LastUpdate, "LastUpdate")
         LoadConfig(TimeOutWeb, "TimeOutWeb")
         LoadConfig(ProxyUse, "ProxyUse")
+        LoadConfig(UrlUpdate, "UrlUpdate")
         LoadConfig(LastCenterLati, "LastCenterLati")
         LoadConfig(LastCenterLongi, "LastCenterLongi")
         ' Colours are loaded after every other setting.
@@ -239,6 +244,7 @@ Module ModDataConfigVariables
         SaveConfig(LastUpdate, "LastUpdate")
         SaveConfig(TimeOutWeb, "TimeOutWeb")
         SaveConfig(ProxyUse, "ProxyUse")
+        SaveConfig(UrlUpdate, "UrlUpdate")
         SaveConfig(LastCenterLati, "LastCenterLati")
         SaveConfig(LastCenterLongi, "LastCenterLongi")
         SaveColors()

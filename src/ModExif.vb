@@ -55,8 +55,12 @@ Module ModExif
 
         g.Dispose()
 
-        ' Copies the capture date onto the resized image.
-        ImRetailleImage.SetPropertyItem(PropertyItem)
+        ' Copies the capture date onto the resized image. libgdiplus refuses it on a bitmap made in
+        ' memory; the copy then has no date.
+        Try
+            ImRetailleImage.SetPropertyItem(PropertyItem)
+        Catch ex As Exception
+        End Try
 
         Return ImRetailleImage
     End Function
@@ -110,7 +114,7 @@ Module ModExif
         Dim Temps As Date
 
         ' This is outside the Try, so a non-image file throws to the caller.
-        Info = Image.FromFile(Fichier)
+        Info = Image.FromFile(Fichier.Replace("\", IO.Path.DirectorySeparatorChar))
 
         If NbFichierImageTrouve > 0 Then
             FInfo.AfficheInfo(Trad("Analyse les images pour le KML...") & " (" & Trad("Fichiers Trouvés") & " " & NbFichierImageTrouve.ToString & ")", Info)

@@ -49,7 +49,7 @@ Module ModExportKML
 		End If
 		
 		' Sauvegarde du Logo Google Maps
-		ImMKGPXExportLogo.Save(PathConfig & "\KMZ\logo.png",ImageFormat.Png)
+		ImMKGPXExportLogo.Save((PathConfig & "\KMZ\logo.png").Replace("\", IO.Path.DirectorySeparatorChar),ImageFormat.Png)
 		' Colons are removed because Windows file names cannot contain them. This needs at least
 		' one point in GPSTous. Two logs starting at the same time write the same file name, and
 		' the later export replaces the earlier one.
@@ -519,7 +519,7 @@ Module ModExportKML
 	''' appended here because the photo styles are only known once InsertionImages has run.
 	''' </summary>
 	Private Sub KMLPied()
-		Dim InfoFileName As New IO.FileInfo(SourceFile)
+		Dim InfoFileName As New IO.FileInfo(If(SourceFile <> "", SourceFile, SourcePath))
 		Ligne = Ligne & RetourLigne &  "<description>" & Trad("De") & " " &  GPSPointDebut.time & _
 											" " & Trad("à") & " " & GPSPointFin.time & "</description>" 
 		Ligne = Ligne & RetourLigne & "<name>" & Trad("Vol") & ": " & InfoFileName.Name & "</name>" 
@@ -900,11 +900,11 @@ Module ModExportKML
 					Else
 						FInfo.AfficheInfo(Trad("Ajout de l'image au KML..."),Image)
 					End If
-					Image = Image.FromFile(Fichier)
+					Image = Image.FromFile(Fichier.Replace("\", IO.Path.DirectorySeparatorChar))
 					' The resized copy is saved under the original file name, and that name is the
 					' href used by the overlay and the photo style.
 					Image = RetailleImage(Image , 1024, -1)
-					Image.Save(PathConfig & "\KMZ\" & FichierTrouve,ImageFormat.Jpeg)
+					Image.Save((PathConfig & "\KMZ\" & FichierTrouve).Replace("\", IO.Path.DirectorySeparatorChar),ImageFormat.Jpeg)
 					KML_PhotoOverlay(Fichier,GPSTous(j),FichierTrouve,FichierTrouve)
 					' This changes the shared array entry, so the added name stays on that point
 					' for the rest of the run. A second photo at the same point appends to it
@@ -953,7 +953,7 @@ Module ModExportKML
 							VirguleToPoint(Format(GPSMK.lat,"0.000000")) & "," &
 							VirguleToPoint(Format(GPSMK.ele,"0.00")) & RetourLigne
 
-		Image1 = Drawing.Image.FromFile(Image)
+		Image1 = Drawing.Image.FromFile(Image.Replace("\", IO.Path.DirectorySeparatorChar))
 		LargeurImage = Image1.Width
 		HauteurImage = Image1.Height
 		RatioXY = LargeurImage / HauteurImage
