@@ -85,7 +85,7 @@ Public Class TestsExport
         Using F = Demarre(VolDeTest(Dossier), Dossier, True, False, False, "Sat")
             F.CheckBoxImportPhotoKML.Checked = True
             SourcePathImages = Photos
-            ' L'appareil est à GMT : 13:00:05 + 2 h tombe sur le deuxième point
+            ' Appareil à GMT-2 (le bouton « - » ajoute le décalage) : 13:00:05 + 2 h tombe sur le deuxième point
             F.RadioButtonIncTemps.Checked = True
             F.DateTimePickerDecalage.Value = F.DateTimePickerDecalage.Value.Date.AddHours(2)
             F.ButtonExport.PerformClick()
@@ -108,11 +108,14 @@ Public Class TestsExport
     Sub ExportKML_LogSurPlace()
         ' A cette latitude, la distance d'un point à lui-même donnait NaN
         Dim Dossier As String = NouveauDossier()
-        Dim Gpx As String = EcritGpx(Path.Combine(Dossier, "sol.gpx"), "45.001851 6.5 15:00:04", "45.001851 6.5 15:00:05")
-        Using F = Demarre(Gpx, Dossier, True, False, False, "Sat")
+        EcritGpx(Path.Combine(Dossier, "sol.gpx"), "45.001851 6.5 15:00:04", "45.001851 6.5 15:00:05")
+        ' Source dossier : le vol prend le nom du dossier
+        Using F = Demarre(Dossier, Dossier, True, False, False, "Sat")
             F.ButtonExport.PerformClick()
         End Using
-        Assert.Contains("<range>0</range>", LitKmz(Path.Combine(Dossier, "2012-03-23T150004Z.kmz"), "doc.kml"))
+        Dim Doc As String = LitKmz(Path.Combine(Dossier, "2012-03-23T150004Z.kmz"), "doc.kml")
+        Assert.Contains("<range>0</range>", Doc)
+        Assert.Contains("<name>Vol: " & Path.GetFileName(Dossier) & "</name>", Doc)
     End Sub
 
     <Fact>
