@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Net
+Imports System.Xml
 Partial Module ModFindGPS
 
     ''' <summary>
