@@ -92,19 +92,19 @@ Public Class FrmMain
                 CreationFichierKML()
                 If C_ExportKMLAuto = True Then
                     ' Opens the file with the application associated with its extension.
-                    Process.Start(FichierKML)
+                    OuvreFichier(FichierKML)
                 End If
             End If
             If C_ExportCSV Then
                 ExportCSV(GPSTous)
                 If C_ExportCSVAuto Then
-                    Process.Start(FichierCSV)
+                    OuvreFichier(FichierCSV)
                 End If
             End If
             If C_ExportIMA Then
                 ExportImage(GPSTous)
                 If C_ExportIMAAuto Then
-                    Process.Start(FichierImage)
+                    OuvreFichier(FichierImage)
                 End If
             End If
 

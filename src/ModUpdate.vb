@@ -13,7 +13,7 @@ Module ModUpdate
         Dialogue.RichTextBox1.Text = Nouveautes
         Dialogue.LabelQuestion.Text = Trad("Télécharger ?")
         If Dialogue.ShowDialog() = DialogResult.OK Then
-            Process.Start(UrlUpdate)
+            OuvreFichier(UrlUpdate)
         End If
     End Sub
 

@@ -144,4 +144,29 @@ Public Class TestsExport
             Assert.Equal(620, Graphique.Height)
         End Using
     End Sub
+
+    <Fact>
+    Sub ExportAuto_OuvreLeFichierParXdgOpen()
+        Dim Dossier As String = NouveauDossier()
+        Dim Outil As String = NouveauDossier()
+        Dim Trace As String = Path.Combine(Outil, "ouvert.txt")
+        File.WriteAllText(Path.Combine(Outil, "xdg-open"), "#!/bin/sh" & vbLf & "printf '%s' ""$1"" > ""$0.txt"" && mv ""$0.txt"" """ & Trace & """" & vbLf)
+        Diagnostics.Process.Start("chmod", "+x """ & Path.Combine(Outil, "xdg-open") & """").WaitForExit()
+        Dim Chemin As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", Outil & ":" & Chemin)
+        Try
+            Using F = Demarre(VolDeTest(Dossier), Dossier, False, True, False, "Sat")
+                F.CheckBoxExportCSVAuto.Checked = True
+                F.ButtonExport.PerformClick()
+                Assert.True(F.ButtonExport.Enabled)
+            End Using
+            For i = 1 To 50
+                If File.Exists(Trace) Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+            Assert.Equal(Path.Combine(Dossier, "2012-03-23T150004Z.csv"), File.ReadAllText(Trace))
+        Finally
+            Environment.SetEnvironmentVariable("PATH", Chemin)
+        End Try
+    End Sub
 End Class
