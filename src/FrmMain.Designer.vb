@@ -244,7 +244,7 @@ Partial Class FrmMain
         'DateTimePickerDecalage
         '
         Me.DateTimePickerDecalage.CustomFormat = "HH:mm"
-        Me.DateTimePickerDecalage.Format = System.Windows.Forms.DateTimePickerFormat.Time
+        Me.DateTimePickerDecalage.Format = System.Windows.Forms.DateTimePickerFormat.Custom
         Me.DateTimePickerDecalage.Location = New System.Drawing.Point(62, 32)
         Me.DateTimePickerDecalage.Name = "DateTimePickerDecalage"
         Me.DateTimePickerDecalage.ShowUpDown = True

@@ -127,7 +127,9 @@ Public Class FrmMain
     End Sub
     Private Sub RempliCheckedListBoxAff()
         ' Each item starts from its stored flag, so rebuilding after a language change keeps the
-        ' selection.
+        ' selection. Clearing a list with a selected item raises SelectedValueChanged, whose
+        ' ReleveOption would reset every flag, so it is not handled during the rebuild.
+        RemoveHandler CheckedListBoxAff.SelectedValueChanged, AddressOf CheckedListBoxAff_SelectedValueChanged
         CheckedListBoxAff.Items.Clear()
         CheckedListBoxAff.Items.Add(Trad("Temps de Vol"), S_FlightTime)
         CheckedListBoxAff.Items.Add(Trad("Sat"), S_sat)
@@ -150,6 +152,7 @@ Public Class FrmMain
         CheckedListBoxAff.Items.Add(Trad("Distance Cible"), S_TargetDistance)
         CheckedListBoxAff.Items.Add(Trad("Joysticks RC"), S_RCSticks)
         CheckedListBoxAff.Items.Add(Trad("Joysticks GPS"), S_GPSSticks)
+        AddHandler CheckedListBoxAff.SelectedValueChanged, AddressOf CheckedListBoxAff_SelectedValueChanged
 
     End Sub
 

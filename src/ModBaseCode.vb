@@ -8,7 +8,7 @@ Module ModBaseCode
     ''' </summary>
     Public AppPath As String = Path.GetDirectoryName([System].Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
     Public PathConfig As String = Path.GetDirectoryName(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)) + "\ValriLin.Info\MKGPXExport"
-    Public PathDocs As String = Path.GetDirectoryName(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments))
+    Public PathDocs As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
 
     Public RetourLigne As String = Chr(13) & Chr(10)
     Public FInfo As New FrmInfo

@@ -23,14 +23,15 @@ Module ModDataConfig
         If LesData IsNot Nothing Then LesData.Dispose()
         LesData = New DataSet(FileSTR)
         ' Loading needs both the data file and the schema file ConfigsS.XML. If either is missing,
-        ' an empty table is built and saved over the data file.
+        ' or the schema cannot be read, an empty table is built and saved over the data file.
         If File.Exists(dataFileConfig) And File.Exists(PathConfig & "\" & FileSTR & "S" & ExtConf) Then
             Try
                 LesData.ReadXmlSchema(PathConfig & "\" & FileSTR & "S" & ExtConf)
                 LesData.ReadXml(dataFileConfig)
             Catch ex As Exception
             End Try
-        Else
+        End If
+        If LesData.Tables(FileSTR) Is Nothing Then
             ' Names and values are both stored as text. The typed parsing happens in LoadConfig.
             LesData.Tables.Add(FileSTR)
             With LesData.Tables(FileSTR)

@@ -177,6 +177,8 @@ Module ModDataConfigVariables
     ''' </summary>
     Private Sub LoadColors()
         LoadConfig(Color_Line, "ColorLine")
+        LoadConfig(Color_Ele, "Color_Ele")
+        LoadConfig(Color_Sat, "Color_Sat")
         LoadConfig(Color_Altimeter, "Color_Altimeter")
         LoadConfig(Color_Variometer, "Color_Variometer")
         LoadConfig(Color_Course, "Color_Course")
@@ -257,6 +259,8 @@ Module ModDataConfigVariables
     ''' </summary>
     Private Sub SaveColors()
         SaveConfig(Color_Line, "ColorLine")
+        SaveConfig(Color_Ele, "Color_Ele")
+        SaveConfig(Color_Sat, "Color_Sat")
         SaveConfig(Color_Altimeter, "Color_Altimeter")
         SaveConfig(Color_Variometer, "Color_Variometer")
         SaveConfig(Color_Course, "Color_Course")

@@ -15,9 +15,8 @@ Module ModExif
     ''' Bitmap throws.
     ''' </summary>
     Public Function RetailleImage(ByVal ImImage As Image, Optional ByVal Width As Integer = -1, Optional ByVal Height As Integer = -1) As Image
-        ' Tag 306 (&H132) is the EXIF date and time. GetPropertyItem throws if the photo lacks it,
-        ' before the previous result is disposed.
-        Dim PropertyItem = ImImage.GetPropertyItem(306)
+        ' Tag 306 (&H132) is the EXIF date and time. A photo without it gives a copy without it.
+        Dim PropertyItem = If(Array.IndexOf(ImImage.PropertyIdList, 306) >= 0, ImImage.GetPropertyItem(306), Nothing)
 
         Dim g As Graphics
         Dim DestR As Rectangle
@@ -58,7 +57,7 @@ Module ModExif
         ' Copies the capture date onto the resized image. libgdiplus refuses it on a bitmap made in
         ' memory; the copy then has no date.
         Try
-            ImRetailleImage.SetPropertyItem(PropertyItem)
+            If PropertyItem IsNot Nothing Then ImRetailleImage.SetPropertyItem(PropertyItem)
         Catch ex As Exception
         End Try
 
@@ -69,7 +68,7 @@ Module ModExif
     ''' Example: 4000x3000 at 0.25 gives 1000x750.
     ''' </summary>
     Public Function RetailleImage(ByVal ImImage As Image, ByVal Multiplicateur As Double) As Image
-        Dim PropertyItem = ImImage.GetPropertyItem(306)
+        Dim PropertyItem = If(Array.IndexOf(ImImage.PropertyIdList, 306) >= 0, ImImage.GetPropertyItem(306), Nothing)
 
         Dim g As Graphics
         Dim DestR As Rectangle
@@ -104,7 +103,7 @@ Module ModExif
 
         g.Dispose()
 
-        ImRetailleImage.SetPropertyItem(PropertyItem)
+        If PropertyItem IsNot Nothing Then ImRetailleImage.SetPropertyItem(PropertyItem)
 
         Return ImRetailleImage
     End Function

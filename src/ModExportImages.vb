@@ -193,9 +193,9 @@ Module ModExportImages
 
         'enregistement de l'image.
         FichierImage = DestinationPath & "\" & GPS(0).time.Replace(":", "") & ".png"
-        ImTableau.Save(FichierImage.Replace("\", IO.Path.DirectorySeparatorChar), ImageFormat.Png)
         ' The Graphics is released here, but ImTableau stays alive in the module field.
         LaGFX.Dispose()
+        ImTableau.Save(FichierImage.Replace("\", IO.Path.DirectorySeparatorChar), ImageFormat.Png)
 
     End Sub
 

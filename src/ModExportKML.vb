@@ -201,7 +201,7 @@ Module ModExportKML
 		LigneStyle = ""
 		Ligne = ""
 		Ligne = "<?xml version=""1.0"" encoding=""UTF-8""?>"
-		Ligne = Ligne & RetourLigne & "<kml xmlns=""http://earth.google.com/kml/2.0"">"
+		Ligne = Ligne & RetourLigne & "<kml xmlns=""http://earth.google.com/kml/2.0"" xmlns:gx=""http://www.google.com/kml/ext/2.2"">"
 		Ligne = Ligne & RetourLigne & "<Document>"
 		IconNormal
 		IconHome
@@ -522,7 +522,7 @@ Module ModExportKML
 		Dim InfoFileName As New IO.FileInfo(If(SourceFile <> "", SourceFile, SourcePath))
 		Ligne = Ligne & RetourLigne &  "<description>" & Trad("De") & " " &  GPSPointDebut.time & _
 											" " & Trad("à") & " " & GPSPointFin.time & "</description>" 
-		Ligne = Ligne & RetourLigne & "<name>" & Trad("Vol") & ": " & InfoFileName.Name & "</name>" 
+		Ligne = Ligne & RetourLigne & "<name>" & Trad("Vol") & ": " & Security.SecurityElement.Escape(InfoFileName.Name) & "</name>" 
 		Ligne = Ligne & RetourLigne & "<open>1</open>"
 		If LigneStyle <> "" then Ligne = Ligne & RetourLigne & LigneStyle
 		Ligne = Ligne & RetourLigne & "</Document>" 
@@ -576,7 +576,7 @@ Module ModExportKML
 		else
 			Ligne = Ligne & RetourLigne & "<Placemark>"
 		End If 
-		Ligne = Ligne & RetourLigne & "<name>" & GPS.Name & "</name>" 
+		Ligne = Ligne & RetourLigne & "<name>" & Security.SecurityElement.Escape(GPS.Name) & "</name>" 
 		If IsTrace Then 
 			Ligne = Ligne & RetourLigne & "<open>0</open>" 
 		else
@@ -900,17 +900,18 @@ Module ModExportKML
 					Else
 						FInfo.AfficheInfo(Trad("Ajout de l'image au KML..."),Image)
 					End If
-					Image = Image.FromFile(Fichier.Replace("\", IO.Path.DirectorySeparatorChar))
-					' The resized copy is saved under the original file name, and that name is the
-					' href used by the overlay and the photo style.
-					Image = RetailleImage(Image , 1024, -1)
+					Using Photo = Drawing.Image.FromFile(Fichier.Replace("\", IO.Path.DirectorySeparatorChar))
+						' The resized copy is saved under the original file name, and that name is the
+						' href used by the overlay and the photo style.
+						Image = RetailleImage(Photo , 1024, -1)
+					End Using
 					Image.Save((PathConfig & "\KMZ\" & FichierTrouve).Replace("\", IO.Path.DirectorySeparatorChar),ImageFormat.Jpeg)
-					KML_PhotoOverlay(Fichier,GPSTous(j),FichierTrouve,FichierTrouve)
+					KML_PhotoOverlay(Fichier,GPSTous(j),Security.SecurityElement.Escape(FichierTrouve),Security.SecurityElement.Escape(FichierTrouve))
 					' This changes the shared array entry, so the added name stays on that point
 					' for the rest of the run. A second photo at the same point appends to it
 					' again.
 					GPSTous(j).Name = GPSTous(j).Name & " " & Trad("Info Photo") & " " &  FichierTrouve
-					KMLAddPlaceMark(GPSTous(j),True,True,FichierTrouve)
+					KMLAddPlaceMark(GPSTous(j),True,True,Security.SecurityElement.Escape(FichierTrouve))
 				End If
 			Next
 			' Dir$() with no argument continues the enumeration started by the Dir$ call with a
@@ -930,7 +931,7 @@ Module ModExportKML
 			KMLLookAt(GPSPointMoy,Distance)
 			Ligne = Ligne & RetourLigne & "</Folder>"
 		End If
-		' Only the last bitmap loaded in the loop is disposed here.
+		' Each loaded photo is released once resized; the last resized copy is disposed here.
 		If Not(Image Is Nothing) then Image.Dispose
 	End Sub
 	

@@ -106,7 +106,8 @@ Public Class TestsDemarrage
         LastUpdate = Now : Color_Line = Color.Gainsboro : LangueTrad = "Français"
 
         ' Un nouveau démarrage relit Configs.XML et son schéma ConfigsS.XML
-        GetType(FrmMain).Assembly.GetType("MKGPXExport.ModDataConfig").GetField("ConfigChargee", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, False)
+        Dim ConfigChargee = GetType(FrmMain).Assembly.GetType("MKGPXExport.ModDataConfig").GetField("ConfigChargee", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        ConfigChargee.SetValue(Nothing, False)
         ChargesToutesVariables()
         Assert.Equal("/vols", SourcePath)
         Assert.Equal(-7200, DecalageTempsImage)
@@ -117,6 +118,13 @@ Public Class TestsDemarrage
         Assert.Equal("English", LangueTrad)
         LastUpdate = Now
         LangueTrad = "Français"
+        SauveToutesVariables()
+
+        ' Un schéma illisible : les réglages repartent d'une table neuve
+        File.WriteAllText(PathConfig & "\ConfigsS.XML", "illisible")
+        ConfigChargee.SetValue(Nothing, False)
+        ChargesToutesVariables()
+        Assert.Equal("/vols", SourcePath)
         SauveToutesVariables()
     End Sub
 End Class

@@ -81,6 +81,11 @@ Public Class TestsExport
             Autre.Save(Path.Combine(Photos, "Autre.jpg"), Imaging.ImageFormat.Jpeg)
         End Using
         File.SetLastWriteTime(Path.Combine(Photos, "Autre.jpg"), New Date(2000, 1, 1))
+        ' Une image sans date EXIF dont l'heure du fichier tombe sur le troisième point
+        Using Ecran As New Bitmap(40, 30)
+            Ecran.Save(Path.Combine(Photos, "Ecran.jpg"), Imaging.ImageFormat.Jpeg)
+        End Using
+        File.SetLastWriteTime(Path.Combine(Photos, "Ecran.jpg"), New Date(2012, 3, 23, 13, 0, 6))
 
         Using F = Demarre(VolDeTest(Dossier), Dossier, True, False, False, "Sat")
             F.CheckBoxImportPhotoKML.Checked = True
@@ -93,8 +98,11 @@ Public Class TestsExport
         Dim Doc As String = LitKmz(FichierKML, "doc.kml")
         Assert.Contains("<PhotoOverlay id=""PhotoOverlay_Photo.jpg"">", Doc)
         Assert.Contains("<Placemark id=""Photo_Photo.jpg"">", Doc)
-        Assert.Contains("<name>1 Photos</name>", Doc)
+        Assert.Contains("<name>2 Photos</name>", Doc)
+        Assert.Contains("<PhotoOverlay id=""PhotoOverlay_Ecran.jpg"">", Doc)
         Assert.DoesNotContain("Autre.jpg", Doc)
+        ' Le document est du XML bien formé (préfixe gx: déclaré)
+        Call New Xml.XmlDocument().LoadXml(Doc)
         Using Zip As New ZipFile(FichierKML)
             Assert.Null(Zip.GetEntry("Autre.jpg"))
             Using Photo As Image = Image.FromStream(Zip.GetInputStream(Zip.GetEntry("Photo.jpg")))
@@ -102,6 +110,7 @@ Public Class TestsExport
                 Assert.Equal(768, Photo.Height)
             End Using
         End Using
+        Assert.Equal(20, RetailleImage(New Bitmap(40, 30), 0.5).Width)
     End Sub
 
     <Fact>
