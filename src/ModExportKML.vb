@@ -900,11 +900,12 @@ Module ModExportKML
 					Else
 						FInfo.AfficheInfo(Trad("Ajout de l'image au KML..."),Image)
 					End If
-					Using Photo = Drawing.Image.FromFile(Fichier.Replace("\", IO.Path.DirectorySeparatorChar))
-						' The resized copy is saved under the original file name, and that name is the
-						' href used by the overlay and the photo style.
-						Image = RetailleImage(Photo , 1024, -1)
-					End Using
+					Image = Image.FromFile(Fichier.Replace("\", IO.Path.DirectorySeparatorChar))
+					' The resized copy is saved under the original file name, and that name is the
+					' href used by the overlay and the photo style.
+					Dim Photo As Bitmap = Image
+					Image = RetailleImage(Photo , 1024, -1)
+					Photo.Dispose()
 					Image.Save((PathConfig & "\KMZ\" & FichierTrouve).Replace("\", IO.Path.DirectorySeparatorChar),ImageFormat.Jpeg)
 					KML_PhotoOverlay(Fichier,GPSTous(j),Security.SecurityElement.Escape(FichierTrouve),Security.SecurityElement.Escape(FichierTrouve))
 					' This changes the shared array entry, so the added name stays on that point
