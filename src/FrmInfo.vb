@@ -32,7 +32,7 @@ Public Class FrmInfo
         rep = MsgBox(Trad("Voulez vous stoper l'analyse des photos ?"), MsgBoxStyle.Question + MsgBoxStyle.YesNo)
         If rep = MsgBoxResult.Yes Then
             ' This form only sets the flag; nothing here clears it.
-            StopAnalaysePhoto = True
+            StopAnalysePhoto = True
         End If
 
 

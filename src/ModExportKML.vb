@@ -11,7 +11,7 @@ Module ModExportKML
 	Public LigneCoordonnes As String = ""
 	Dim LigneStyle As String = ""
 	Public NbFichierImageTrouve As Integer = 0
-	Public StopAnalaysePhoto As Boolean
+	Public StopAnalysePhoto As Boolean
 	
 	
 	''' <summary>
@@ -865,7 +865,7 @@ Module ModExportKML
 		'S'il n'y a pas d'image dans le répertoire défini, aucune photo ne sera ajoutée à la trace KML...
 		If C_ImportPhoto = False Then Exit Sub
 		If Not(IO.Directory.Exists(SourcePathImages)) Then Exit Sub
-		StopAnalaysePhoto = False 
+		StopAnalysePhoto = False 
 		'Cherche les fichiers images
 		Ecris = RetourLigne & "<Folder>"
 		Rep = New DirectoryInfo(SourcePathImages)
@@ -920,7 +920,7 @@ Module ModExportKML
 			' the new pattern.
 			FichierTrouve = Dir$()
 			' The flag is checked only between files, and it is cleared at the start of each run.
-			If StopAnalaysePhoto then Exit Do
+			If StopAnalysePhoto then Exit Do
 		Loop
 		If LigneDebut Then
 			
