@@ -33,25 +33,24 @@ Module ModExportImages
         Dim yMin As Integer = FindMin() - 10
 
         'Largeur du tableau (Nombre de points)
-        Dim YLargeur As Integer = GPSTous.Length * LargeurUn + (LargeurUn * 10)
-        Dim XLargeur As Integer
-        ' XLargeur is used as the bitmap height and is kept symmetric about zero, so value 0 sits
-        ' at row XLargeur / 2. Example: yMax 130 and yMin -40 give a height of 260, with zero at
-        ' row 130.
+        Dim LargeurTableau As Integer = GPSTous.Length * LargeurUn + (LargeurUn * 10)
+        Dim HauteurTableau As Integer
+        ' The height is kept symmetric about zero, so value 0 sits at row HauteurTableau / 2.
+        ' Example: yMax 130 and yMin -40 give a height of 260, with zero at row 130.
         If yMax > -yMin Then
-            XLargeur = (yMax * 2)
+            HauteurTableau = (yMax * 2)
         Else
-            XLargeur = (-yMin * 2)
+            HauteurTableau = (-yMin * 2)
         End If
         Dim DecalX As Integer = LargeurUn * 5
         'Legende
         Call ImageLegende()
-        ' YLargeur is used as the bitmap width: 5 px per point plus 50, then the legend. Example:
-        ' 100 points give 550 plus the legend width.
-        YLargeur = YLargeur + ImLegende.Width
+        ' The width is 5 px per point plus 50, then the legend. Example: 100 points give 550 plus
+        ' the legend width.
+        LargeurTableau = LargeurTableau + ImLegende.Width
         ' The bitmap is never shorter than the legend, so a flat series still shows the whole
         ' legend.
-        If XLargeur < ImLegende.Height Then XLargeur = ImLegende.Height
+        If HauteurTableau < ImLegende.Height Then HauteurTableau = ImLegende.Height
 
         ' The previous chart stays in the module field until the next export and is disposed here.
         If ImTableau IsNot Nothing Then
@@ -59,7 +58,7 @@ Module ModExportImages
         End If
 
         'le tableau
-        ImTableau = New Bitmap(YLargeur, XLargeur)
+        ImTableau = New Bitmap(LargeurTableau, HauteurTableau)
         LaGFX = Graphics.FromImage(ImTableau)
 
         'Ajout d'un fond blanc
@@ -70,7 +69,7 @@ Module ModExportImages
         LaGFX.DrawImage(ImLegende, ImTableau.Width - ImLegende.Width, 0)
 
         'Marquages
-        Dim xPas As Integer = CInt(10 * (Fix(XLargeur / 100)))
+        Dim xPas As Integer = CInt(10 * (Fix(HauteurTableau / 100)))
         ' The grid step is 10 for every full 100 px of height, so a height of 260 gives 20.
         ' Heights under 100 give 0, and the step falls back to 10 because a step of 0 would break
         ' the loop below.
@@ -85,15 +84,15 @@ Module ModExportImages
         ' Grid lines run from the largest multiple of xPas that fits in half the height down to
         ' its negative. Example: a half height of 130 with a step of 20 gives -120 to 120. Each
         ' label is centred vertically on its line.
-        For I = CInt(-(xPas * Fix(CInt(XLargeur / 2) / xPas))) To CInt(xPas * Fix((CInt(XLargeur / 2) / xPas))) Step xPas
-            LaGFX.DrawLine(LePen, LargeurUn + TaillePt.Width, (CInt(XLargeur / 2) - I), (ImTableau.Width - (LargeurUn + ImLegende.Width)), CInt(XLargeur / 2) - I)
-            LaGFX.DrawString(Format(I, "0"), DrawFont, DrawBrush, LargeurUn, CInt(XLargeur / 2) - (I + (TaillePt.Height / 2)))
+        For I = CInt(-(xPas * Fix(CInt(HauteurTableau / 2) / xPas))) To CInt(xPas * Fix((CInt(HauteurTableau / 2) / xPas))) Step xPas
+            LaGFX.DrawLine(LePen, LargeurUn + TaillePt.Width, (CInt(HauteurTableau / 2) - I), (ImTableau.Width - (LargeurUn + ImLegende.Width)), CInt(HauteurTableau / 2) - I)
+            LaGFX.DrawString(Format(I, "0"), DrawFont, DrawBrush, LargeurUn, CInt(HauteurTableau / 2) - (I + (TaillePt.Height / 2)))
         Next
         ' The zero line is 2 px wide. The width is not reset, so every series line drawn below is
         ' also 2 px.
         LePen.Width = 2
         LePen.Color = Color_Line
-        LaGFX.DrawLine(LePen, LargeurUn + TaillePt.Width, CInt(XLargeur / 2), (ImTableau.Width - (LargeurUn + ImLegende.Width)), CInt(XLargeur / 2))
+        LaGFX.DrawLine(LePen, LargeurUn + TaillePt.Width, CInt(HauteurTableau / 2), (ImTableau.Width - (LargeurUn + ImLegende.Width)), CInt(HauteurTableau / 2))
 
         DecalX = CInt(LargeurUn * 2 + TaillePt.Width)
 
@@ -102,90 +101,90 @@ Module ModExportImages
 
             If S_Altimeter = True Then
                 LePen.Color = Color_Altimeter
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).Altimeter, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).Altimeter)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).Altimeter, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).Altimeter)
             End If
             If S_Capacity = True Then
                 LePen.Color = Color_Capacity
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).Capacity, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).Capacity)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).Capacity, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).Capacity)
             End If
             If S_Compass = True Then
                 LePen.Color = Color_Compass
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).Compass, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).Compass)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).Compass, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).Compass)
             End If
             If S_Course = True Then
                 LePen.Color = Color_Course
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).Course, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).Course)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).Course, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).Course)
             End If
             If S_Current = True Then
                 LePen.Color = Color_Current
                 ' Current, ele, NickAngle, RollAngle, sat and Voltage are drawn times 10. FindMax
                 ' and FindMin apply the same factors and must change with them, or those lines
                 ' leave the scale. Example: Voltage 12.6 is plotted at 126.
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - CInt(GPSTous(I).Current * 10), DecalX + LargeurUn, CInt(XLargeur / 2) - CInt(GPSTous(I + 1).Current * 10))
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - CInt(GPSTous(I).Current * 10), DecalX + LargeurUn, CInt(HauteurTableau / 2) - CInt(GPSTous(I + 1).Current * 10))
             End If
             If S_ele = True Then
                 LePen.Color = Color_Ele
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - CInt(GPSTous(I).ele * 10), DecalX + LargeurUn, CInt(XLargeur / 2) - CInt(GPSTous(I + 1).ele * 10))
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - CInt(GPSTous(I).ele * 10), DecalX + LargeurUn, CInt(HauteurTableau / 2) - CInt(GPSTous(I + 1).ele * 10))
             End If
             If S_GPSSticks = True Then
                 LePen.Color = Color_GPSSticksX
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).GPSSticksX, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).GPSSticksX)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).GPSSticksX, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).GPSSticksX)
                 LePen.Color = Color_GPSSticksY
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).GPSSticksY, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).GPSSticksY)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).GPSSticksY, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).GPSSticksY)
                 LePen.Color = Color_GPSSticksZ
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).GPSSticksZ, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).GPSSticksZ)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).GPSSticksZ, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).GPSSticksZ)
             End If
             If S_GroundSpeed = True Then
                 LePen.Color = Color_GroundSpeed
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - CInt(GPSTous(I).GroundSpeed), DecalX + LargeurUn, CInt(XLargeur / 2) - CInt(GPSTous(I + 1).GroundSpeed))
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - CInt(GPSTous(I).GroundSpeed), DecalX + LargeurUn, CInt(HauteurTableau / 2) - CInt(GPSTous(I + 1).GroundSpeed))
             End If
             If S_NickAngle = True Then
                 LePen.Color = Color_NickAngle
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).NickAngle * 10, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).NickAngle * 10)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).NickAngle * 10, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).NickAngle * 10)
             End If
             If S_RCQuality = True Then
                 LePen.Color = Color_RCQuality
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).RCQuality, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).RCQuality)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).RCQuality, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).RCQuality)
             End If
             If S_RCRSSI = True Then
                 LePen.Color = Color_RCRSSI
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).RCRSSI, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).RCRSSI)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).RCRSSI, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).RCRSSI)
             End If
             If S_RCSticks = True Then
                 LePen.Color = Color_RCSticksX
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).RCSticksX, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).RCSticksX)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).RCSticksX, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).RCSticksX)
                 LePen.Color = Color_RCSticksY
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).RCSticksY, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).RCSticksY)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).RCSticksY, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).RCSticksY)
                 LePen.Color = Color_RCSticksZ
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).RCSticksZ, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).RCSticksZ)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).RCSticksZ, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).RCSticksZ)
             End If
             If S_RollAngle = True Then
                 LePen.Color = Color_RollAngle
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).RollAngle * 10, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).RollAngle * 10)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).RollAngle * 10, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).RollAngle * 10)
             End If
             If S_sat = True Then
                 LePen.Color = Color_Sat
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).sat * 10, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).sat * 10)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).sat * 10, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).sat * 10)
             End If
             If S_TargetBearing = True Then
                 LePen.Color = Color_TargetBearing
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).TargetBearing, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).TargetBearing)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).TargetBearing, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).TargetBearing)
             End If
             If S_TargetDistance = True Then
                 LePen.Color = Color_TargetDistance
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - CInt(GPSTous(I).TargetDistance), DecalX + LargeurUn, CInt(XLargeur / 2) - CInt(GPSTous(I + 1).TargetDistance))
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - CInt(GPSTous(I).TargetDistance), DecalX + LargeurUn, CInt(HauteurTableau / 2) - CInt(GPSTous(I + 1).TargetDistance))
             End If
             If S_Variometer = True Then
                 LePen.Color = Color_Variometer
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).Variometer, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).Variometer)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).Variometer, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).Variometer)
             End If
             If S_VerticalSpeed = True Then
                 LePen.Color = Color_VerticalSpeed
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - GPSTous(I).VerticalSpeed, DecalX + LargeurUn, CInt(XLargeur / 2) - GPSTous(I + 1).VerticalSpeed)
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - GPSTous(I).VerticalSpeed, DecalX + LargeurUn, CInt(HauteurTableau / 2) - GPSTous(I + 1).VerticalSpeed)
             End If
             If S_Voltage = True Then
                 LePen.Color = Color_Voltage
-                LaGFX.DrawLine(LePen, DecalX, CInt(XLargeur / 2) - CInt(GPSTous(I).Voltage * 10), DecalX + LargeurUn, CInt(XLargeur / 2) - CInt(GPSTous(I + 1).Voltage * 10))
+                LaGFX.DrawLine(LePen, DecalX, CInt(HauteurTableau / 2) - CInt(GPSTous(I).Voltage * 10), DecalX + LargeurUn, CInt(HauteurTableau / 2) - CInt(GPSTous(I + 1).Voltage * 10))
             End If
 
             DecalX = DecalX + LargeurUn
