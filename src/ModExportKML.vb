@@ -32,7 +32,7 @@ Module ModExportKML
 	Public Sub CreationFichierKML()
 		Dim RepertoireKML As String
 		Dim FichierKMLDoc As String
-		Dim GpsMin As New StrucPointGPS
+		Dim GpsStat As New StrucPointGPS
 		Dim D1 As Double
 		Dim Distance As Integer
 		
@@ -83,28 +83,28 @@ Module ModExportKML
 			If GPSPointMax.ele <> 0 Then
 				If GPSTous(i).ele = GPSPointMax.ele Then
 					'Copy de l'Info 
-					GpsMin = GPSTous(i)
-					GpsMin.Name = Trad("Hauteur Max") & " " & Format(GPSPointMax.ele , "0.0") & " m"
-					KMLAddPlaceMark(GpsMin)
+					GpsStat = GPSTous(i)
+					GpsStat.Name = Trad("Hauteur Max") & " " & Format(GPSPointMax.ele , "0.0") & " m"
+					KMLAddPlaceMark(GpsStat)
 				End If 
 			End If
 			If GPSPointMax.GroundSpeed <> 0 Then
 				If GPSTous(i).GroundSpeed = GPSPointMax.GroundSpeed Then
 					'Copy de l'Info 
-					GpsMin = GPSTous(i)
+					GpsStat = GPSTous(i)
 					' The raw speed is divided by 27.777777 to show Km/h, so a raw 1000 shows as
 					' 36.0 Km/h. The same factor is used at every ground speed display.
-					GpsMin.Name = Trad("Vitesse Max") & " " & Format(GPSPointMax.GroundSpeed/27.777777 , "0.0") & " Km/h"
-					KMLAddPlaceMark(GpsMin)
+					GpsStat.Name = Trad("Vitesse Max") & " " & Format(GPSPointMax.GroundSpeed/27.777777 , "0.0") & " Km/h"
+					KMLAddPlaceMark(GpsStat)
 				End If 
 			End If
 			If GPSPointMax.VerticalSpeed <> 0 Then
 				If GPSTous(i).VerticalSpeed = GPSPointMax.VerticalSpeed Then
 					'Copy de l'Info 
-					GpsMin = GPSTous(i)
+					GpsStat = GPSTous(i)
 					' The raw value is divided by 100, so a raw 250 shows as 2.50 m/s.
-					GpsMin.Name = Trad("Vitesse Verticale Max") & " " & Format(GPSPointMax.VerticalSpeed/100 , "0.00") & " m/s"
-					KMLAddPlaceMark(GpsMin)
+					GpsStat.Name = Trad("Vitesse Verticale Max") & " " & Format(GPSPointMax.VerticalSpeed/100 , "0.00") & " m/s"
+					KMLAddPlaceMark(GpsStat)
 				End If 
 			End If
 			If GPSPointMax.Current <> 0 Then
@@ -113,61 +113,61 @@ Module ModExportKML
 					' extremes are not gated by their options.
 					If S_Current Then 
 						'Copy de l'Info 
-						GpsMin = GPSTous(i)
-						GpsMin.Name = Trad("Courant Max") & " " & Format(GPSPointMax.Current , "0.0") & " A"
-						KMLAddPlaceMark(GpsMin)
+						GpsStat = GPSTous(i)
+						GpsStat.Name = Trad("Courant Max") & " " & Format(GPSPointMax.Current , "0.0") & " A"
+						KMLAddPlaceMark(GpsStat)
 					End If
 				End If 
 			End If
 			If GPSPointMax.TargetDistance <> 0 Then
 				If GPSTous(i).TargetDistance = GPSPointMax.TargetDistance Then
 					'Copy de l'Info 
-					GpsMin = GPSTous(i)
+					GpsStat = GPSTous(i)
 					' The raw value is divided by 10, so a raw 125 shows as 12.5 m.
-					GpsMin.Name = Trad("Distance Cible Max") & " " & Format(GPSPointMax.TargetDistance/10 , "0.0") & " m"
-					KMLAddPlaceMark(GpsMin)
+					GpsStat.Name = Trad("Distance Cible Max") & " " & Format(GPSPointMax.TargetDistance/10 , "0.0") & " m"
+					KMLAddPlaceMark(GpsStat)
 				End If
 			End If 
 			If GPSPointMin.ele <> 0 Then
 				If GPSTous(i).ele = GPSPointMin.ele Then
 					'Copy de l'Info 
-					GpsMin = GPSTous(i)
-					GpsMin.Name = Trad("Hauteur Min") & " " & Format(GPSPointMin.ele , "0.0") & " m"
-					KMLAddPlaceMark(GpsMin)
+					GpsStat = GPSTous(i)
+					GpsStat.Name = Trad("Hauteur Min") & " " & Format(GPSPointMin.ele , "0.0") & " m"
+					KMLAddPlaceMark(GpsStat)
 				End If 
 			End If
 			If GPSPointMin.GroundSpeed <> 0 Then
 				If GPSTous(i).GroundSpeed = GPSPointMin.GroundSpeed Then
 					'Copy de l'Info 
-					GpsMin = GPSTous(i)
-					GpsMin.Name = Trad("Vitesse Min") & " " & Format(GPSPointMin.GroundSpeed/27.777777 , "0.0") & " Km/h"
-					KMLAddPlaceMark(GpsMin)
+					GpsStat = GPSTous(i)
+					GpsStat.Name = Trad("Vitesse Min") & " " & Format(GPSPointMin.GroundSpeed/27.777777 , "0.0") & " Km/h"
+					KMLAddPlaceMark(GpsStat)
 				End If 
 			End If
 			If GPSPointMin.VerticalSpeed <> 0 Then
 				If GPSTous(i).VerticalSpeed = GPSPointMin.VerticalSpeed Then
 					'Copy de l'Info 
-					GpsMin = GPSTous(i)
-					GpsMin.Name = Trad("Vitesse Verticale Min") & " " & Format(GPSPointMin.VerticalSpeed/100 , "0.00") & " m/s"
-					KMLAddPlaceMark(GpsMin)
+					GpsStat = GPSTous(i)
+					GpsStat.Name = Trad("Vitesse Verticale Min") & " " & Format(GPSPointMin.VerticalSpeed/100 , "0.00") & " m/s"
+					KMLAddPlaceMark(GpsStat)
 				End If 
 			End If
 			If GPSPointMin.Current <> 0 Then
 				If GPSTous(i).Current = GPSPointMin.Current Then
 					If S_Current then 
 						'Copy de l'Info 
-						GpsMin = GPSTous(i)
-						GpsMin.Name = Trad("Courant Min") & " " & Format(GPSPointMin.Current , "0.0") & " A"
-						KMLAddPlaceMark(GpsMin)
+						GpsStat = GPSTous(i)
+						GpsStat.Name = Trad("Courant Min") & " " & Format(GPSPointMin.Current , "0.0") & " A"
+						KMLAddPlaceMark(GpsStat)
 					End If
 				End If 
 			End If
 			If GPSPointMin.TargetDistance <> 0 Then
 				If GPSTous(i).TargetDistance = GPSPointMin.TargetDistance Then
 					'Copy de l'Info 
-					GpsMin = GPSTous(i)
-					GpsMin.Name = Trad("Distance Cible Min") & " " & Format(GPSPointMin.TargetDistance/10 , "0.0") & " m"
-					KMLAddPlaceMark(GpsMin)
+					GpsStat = GPSTous(i)
+					GpsStat.Name = Trad("Distance Cible Min") & " " & Format(GPSPointMin.TargetDistance/10 , "0.0") & " m"
+					KMLAddPlaceMark(GpsStat)
 				End If
 			End If
 		Next
