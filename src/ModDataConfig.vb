@@ -153,12 +153,6 @@ Module ModDataConfig
                 Else
                     ModifConfig(Nom, Variable.ToString)
                 End If
-            Case "System.Lng"
-                If RetrouveConfig(Nom) <> "" Then
-                    Variable = CLng(RetrouveConfig(Nom))
-                Else
-                    ModifConfig(Nom, Variable.ToString)
-                End If
             ' Colours are stored as "R,G,B", for example "255,128,0". Alpha is not stored, and the
             ' colour read back is opaque.
             Case "System.Drawing.Color"
