@@ -63,7 +63,7 @@ Module ModDataConfig
         If Not ConfigChargee Then ChargerConfig()
         Dim Rows() As DataRow
         Dim SelectCrit As String
-        Dim Tbl As New DataTable
+        Dim Tbl As DataTable
         SelectCrit = "Nom = '" & Nom & "'"
         Tbl = LesData.Tables(FileSTR)
         Rows = Tbl.Select(SelectCrit, "")
@@ -89,7 +89,7 @@ Module ModDataConfig
         If Not ConfigChargee Then ChargerConfig()
         Dim Rows() As DataRow
         Dim SelectCrit As String
-        Dim Tbl As New DataTable
+        Dim Tbl As DataTable
         Dim i As String = ""
         SelectCrit = "Nom = '" & Nom & "'"
         Tbl = LesData.Tables(FileSTR)
@@ -162,8 +162,7 @@ Module ModDataConfig
                     ' The stored text needs at least three comma-separated numbers.
                     Variable = Color.FromArgb(CInt(strWords(0)), CInt(strWords(1)), CInt(strWords(2)))
                 Else
-                    Dim i As String = Variable.R.ToString & "," & Variable.G.ToString & "," & Variable.B.ToString
-                    ModifConfig(Nom, i)
+                    ModifConfig(Nom, Variable.R.ToString & "," & Variable.G.ToString & "," & Variable.B.ToString)
                 End If
         End Select
         Return Variable
@@ -175,8 +174,7 @@ Module ModDataConfig
         Dim Typo As String = Variable.GetType.ToString
         Select Case Typo
             Case "System.Drawing.Color"
-                Dim i As String = Variable.R.ToString & "," & Variable.G.ToString & "," & Variable.B.ToString
-                ModifConfig(Nom, i)
+                ModifConfig(Nom, Variable.R.ToString & "," & Variable.G.ToString & "," & Variable.B.ToString)
             Case Else
                 ModifConfig(Nom, Variable.ToString)
         End Select
