@@ -27,7 +27,7 @@ Module ModExif
         End If
 
         'Je calcule le multiplicateur 
-        Dim coefficient As Double = CDbl(ImImage.Width) / CDbl(ImImage.Height)
+        Dim coefficient As Double = ImImage.Width / ImImage.Height
         If Width = -1 Then Width = CInt(Height * coefficient)
         If Height = -1 Then Height = CInt(Width / coefficient)
 

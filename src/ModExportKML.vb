@@ -20,10 +20,7 @@ Module ModExportKML
 	''' number formatted without group separators.
 	''' </summary>
 	Public Function VirguleToPoint(LaString As String) As String
-		Dim NewString As String 
-		NewString = LaString _
-						.Replace(",", ".")
-		Return NewString
+		Return LaString.Replace(",", ".")
 	End Function
 	
 	'---------------------------------------------------------------------
